@@ -343,7 +343,7 @@ Partial Friend Class LicenseManager
 
     Friend Function HasAgencyLicense() As Boolean
         For Each app As ApplicationEntry In Applications
-            For Each license As LicenseEntry In app.Licenses
+            For Each license As ApplicationEntry.LicenseEntry In app.Licenses
                 If license.LicenseForm = BelneDex.Enums.LicenseFormEnum.Agency Then
                     Return True
                 End If
@@ -360,7 +360,7 @@ Partial Friend Class LicenseManager
         Try
             Dim app As ApplicationEntry = FindApplication(aAppId)
             If app IsNot Nothing Then
-                Dim license As LicenseEntry = app.FindLicenseByVersion(aVersion)
+                Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
                 If license IsNot Nothing Then
                     aMaxRevision = license.MaxRevision
                     ' Refuses only when all three hold: maintenance ended before now, a cap is set
@@ -385,7 +385,7 @@ Partial Friend Class LicenseManager
         Dim result As Integer = 0
         Dim app As ApplicationEntry = FindApplication(aAppId)
         If app IsNot Nothing Then
-            Dim license As LicenseEntry = app.FindLicenseByVersion(aVersion)
+            Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
             If license IsNot Nothing Then
                 result = license.UsingLicenseId
             End If
@@ -399,7 +399,7 @@ Partial Friend Class LicenseManager
     Friend Sub SetEntryData(ByVal aAppId As UShort, ByVal aVersion As Short, ByVal aData As String)
         Dim app As ApplicationEntry = FindApplication(aAppId)
         If app IsNot Nothing Then
-            Dim license As LicenseEntry = app.FindLicenseByVersion(aVersion)
+            Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
             If license IsNot Nothing Then
                 Using regKey As Microsoft.Win32.RegistryKey = CreateKey(license.RegistryKey, RegPlaceEnum.CurrentUser)
                     regKey.SetValue(PayloadStrings.DecodeStringAt1274Len24(), aData, RegistryValueKind.String)
@@ -417,7 +417,7 @@ Partial Friend Class LicenseManager
         Dim result As Byte() = Nothing
         Dim app As ApplicationEntry = FindApplication(aAppId)
         If app IsNot Nothing Then
-            Dim license As LicenseEntry = app.FindLicenseByVersion(aVersion)
+            Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
             If license IsNot Nothing Then
                 Using regKey As Microsoft.Win32.RegistryKey = CreateKey(license.RegistryKey, RegPlaceEnum.CurrentUser)
                     Dim text As String = ""
@@ -483,7 +483,7 @@ Partial Friend Class LicenseManager
         Dim sizeText As String = String.Format(PayloadStrings.DecodeStringAt1544Len14(), aWidth, aHeight)
         Dim app As ApplicationEntry = FindApplication(aAppId)
         If app IsNot Nothing Then
-            Dim license As LicenseEntry = app.FindLicenseByVersion(aVersion)
+            Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
             If license IsNot Nothing Then
                 Using regKey As Microsoft.Win32.RegistryKey = CreateKey(license.RegistryKey, RegPlaceEnum.CurrentUser)
                     regKey.SetValue(aValueName, sizeText, RegistryValueKind.String)
@@ -501,7 +501,7 @@ Partial Friend Class LicenseManager
         aHeight = 0
         Dim app As ApplicationEntry = FindApplication(aAppId)
         If app IsNot Nothing Then
-            Dim license As LicenseEntry = app.FindLicenseByVersion(aVersion)
+            Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
             If license IsNot Nothing Then
                 Using regKey As Microsoft.Win32.RegistryKey = CreateKey(license.RegistryKey, RegPlaceEnum.CurrentUser)
                     Dim sizeText As String = ""
@@ -532,7 +532,7 @@ Partial Friend Class LicenseManager
     Friend Sub SetEntryValue(ByVal aValueName As String, ByVal aAppId As UShort, ByVal aVersion As Short, ByVal aValue As Integer)
         Dim app As ApplicationEntry = FindApplication(aAppId)
         If app IsNot Nothing Then
-            Dim license As LicenseEntry = app.FindLicenseByVersion(aVersion)
+            Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
             If license IsNot Nothing Then
                 Using regKey As Microsoft.Win32.RegistryKey = CreateKey(license.RegistryKey, RegPlaceEnum.CurrentUser)
                     regKey.SetValue(aValueName, aValue, RegistryValueKind.String)
@@ -549,7 +549,7 @@ Partial Friend Class LicenseManager
         aValue = 0
         Dim app As ApplicationEntry = FindApplication(aAppId)
         If app IsNot Nothing Then
-            Dim license As LicenseEntry = app.FindLicenseByVersion(aVersion)
+            Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
             If license IsNot Nothing Then
                 Using regKey As Microsoft.Win32.RegistryKey = CreateKey(license.RegistryKey, RegPlaceEnum.CurrentUser)
                     If regKey.GetValue(aValueName) IsNot Nothing Then
@@ -606,7 +606,7 @@ Partial Friend Class LicenseManager
     Friend Sub SetEntryRunning(ByVal aAppId As UShort, ByVal aVersion As Short, ByVal aRunning As Boolean)
         Dim app As ApplicationEntry = FindApplication(aAppId)
         If app IsNot Nothing Then
-            Dim license As LicenseEntry = app.FindLicenseByVersion(aVersion)
+            Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
             If license IsNot Nothing Then
                 license.Running = aRunning
             End If
@@ -644,8 +644,8 @@ Partial Friend Class LicenseManager
                 result = False
                 Return result
             End If
-            LoadUserData()
             Dim subKeyNames As String() = regKey.GetSubKeyNames()
+            LoadUserData()
             For Each subKeyName As String In subKeyNames
                 Dim app As New ApplicationEntry(Me.RegistryKey & PayloadStrings.DecodeStringAt144Len2() & subKeyName, CipherIv, CipherKey)
                 If IsNumeric(subKeyName) Then
@@ -795,6 +795,19 @@ Partial Friend Class LicenseManager
                 End If
             End Using
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Hands the root's saved credentials on to the application's key, under the values that
+    ''' LoadEntry reads before the root's, so the application loads them at its next load.
+    ''' </summary>
+    Private Sub bk(ByVal aAppId As Integer)
+        Dim app As New ApplicationEntry(Me.RegistryKey, CStr(aAppId), CipherIv, CipherKey)
+        Using rootKey As Microsoft.Win32.RegistryKey = OpenKey(Me.RegistryKey, False, RegPlaceEnum.CurrentUser)
+            app.AppCN = CStr(rootKey.GetValue(PayloadStrings.DecodeStringAt822Len4()))
+            app.AppUser = CStr(rootKey.GetValue(PayloadStrings.DecodeStringAt460Len8()))
+            app.AppUserIDDefDisp = CInt(rootKey.GetValue(PayloadStrings.DecodeStringAt2276Len26()))
+        End Using
     End Sub
 
     ''' <summary>
@@ -981,10 +994,10 @@ Partial Friend Class LicenseManager
     ''' Unlike FindApplication followed by FindLicenseByVersion, this searches every application
     ''' with the ID, not just the first.
     ''' </summary>
-    Friend Function FindLicense(ByVal aAppId As UShort, ByVal aVersion As Short) As LicenseEntry
+    Friend Function FindLicense(ByVal aAppId As UShort, ByVal aVersion As Short) As ApplicationEntry.LicenseEntry
         For Each app As ApplicationEntry In Applications
             If app.ApplicationID = aAppId Then
-                For Each license As LicenseEntry In app.Licenses
+                For Each license As ApplicationEntry.LicenseEntry In app.Licenses
                     If license.Version = aVersion Then
                         Return license
                     End If
@@ -997,9 +1010,9 @@ Partial Friend Class LicenseManager
     ''' <summary>
     ''' Returns the first match across all applications; aAppId is written only on a match.
     ''' </summary>
-    Friend Function FindLicenseByName(ByVal aApplicationName As String, ByRef aAppId As UShort) As LicenseEntry
+    Friend Function FindLicenseByName(ByVal aApplicationName As String, ByRef aAppId As UShort) As ApplicationEntry.LicenseEntry
         For Each app As ApplicationEntry In Applications
-            For Each license As LicenseEntry In app.Licenses
+            For Each license As ApplicationEntry.LicenseEntry In app.Licenses
                 If license.ApplicationName = aApplicationName Then
                     aAppId = app.ApplicationID
                     Return license
@@ -1034,7 +1047,7 @@ Partial Friend Class LicenseManager
         Dim result As Integer
         Dim info As BelneDex.ServerIfCommon.BDLicenseInfo
         For Each app As ApplicationEntry In Applications
-            For Each license As LicenseEntry In app.Licenses
+            For Each license As ApplicationEntry.LicenseEntry In app.Licenses
                 info = New BelneDex.ServerIfCommon.BDLicenseInfo()
                 With info
                     .ApplicationID = app.ApplicationID
@@ -1045,7 +1058,7 @@ Partial Friend Class LicenseManager
                     .LicenseForm = CByte(license.LicenseForm)
                     .TransmitFlag = CByte(license.TransmitFlag)
                     .UsingLicenseID = license.UsingLicenseId
-                    For Each opt As LicenseOption In license.Options
+                    For Each opt As ApplicationEntry.LicenseOption In license.Options
                         Dim optionInfo As New BelneDex.ServerIfCommon.[Option]()
                         optionInfo.OptionID = opt.OptionId
                         optionInfo.OptionName = opt.OptionName
@@ -1252,8 +1265,8 @@ Partial Friend Class LicenseManager
                 If appKey Is Nothing Then
                     Return result
                 End If
-                LoadEntry()
                 Dim entryNames As String() = appKey.GetSubKeyNames()
+                LoadEntry()
                 For Each entryName As String In entryNames
                     Using licensesKey As Microsoft.Win32.RegistryKey = OpenKey(_registryKey & PayloadStrings.DecodeStringAt1568Len16(), False, RegPlaceEnum.CurrentUser)
                         Dim licenseNames As String() = licensesKey.GetSubKeyNames()
@@ -1778,6 +1791,45 @@ Partial Friend Class LicenseManager
                 End Using
                 Return result
             End Function
+
+            ''' <summary>
+            ''' Writes a changed licence back: its data in the layout that DecodeLicenseData reads
+            ''' (an unset date as 0), and its name and installation folder joined by the comma that
+            ''' LoadLicense splits on. Then each option saves itself.
+            ''' </summary>
+            Friend Sub ge()
+                If _changeFlags <> 0 Then
+                    Dim pack = Function(aDate As DateTime) As UShort
+                                   If aDate = Nothing Then Return 0
+                                   Return New DateCodec.PackedDate With {.Year = aDate.Year, .Month = aDate.Month, .Day = aDate.Day}.Ymd
+                               End Function
+                    Dim data As New List(Of Byte)
+                    data.AddRange(BitConverter.GetBytes(_version))
+                    data.AddRange(BitConverter.GetBytes(_revision))
+                    data.AddRange(BitConverter.GetBytes(_availableFlag))
+                    data.AddRange(BitConverter.GetBytes(_usingLicenseId))
+                    data.AddRange(BitConverter.GetBytes(pack(_licenseExpirationDate)))
+                    data.AddRange(BitConverter.GetBytes(pack(_rendExpirationDate)))
+                    data.Add(CByte(_licenseForm))
+                    data.Add(CByte(_originalFlag))
+                    data.Add(CByte(_transmitFlag))
+                    If _licenseRegistrationDate = Nothing Then
+                        data.AddRange(New Byte() {0, 0, 0})
+                    Else
+                        data.AddRange(New Byte() {CByte(_licenseRegistrationDate.Year - 2000), CByte(_licenseRegistrationDate.Month), CByte(_licenseRegistrationDate.Day)})
+                    End If
+                    data.AddRange(BitConverter.GetBytes(_maxRevision))
+                    Dim cipher As New RegistryCipher(RegistryCipher.CryptoConfigEnum.TripleDES) With {.IV = _cipherIv, .Key = _cipherKey}
+                    Using regKey As Microsoft.Win32.RegistryKey = CreateKey(_registryKey, RegPlaceEnum.CurrentUser)
+                        regKey.SetValue(PayloadStrings.DecodeStringAt498Len6(), cipher.EncryptBytes(data.ToArray()), RegistryValueKind.String)
+                        regKey.SetValue(PayloadStrings.DecodeStringAt942Len8(), cipher.EncryptText(_applicationName & "," & _installationDir), RegistryValueKind.String)
+                    End Using
+                    _changeFlags = 0
+                End If
+                For Each opt As LicenseOption In Options
+                    opt.SaveOption()
+                Next
+            End Sub
 
             ''' <summary>
             ''' Stored like LicenseManager.UserLicenseAdministerRunning: True as DWORD -1 and False

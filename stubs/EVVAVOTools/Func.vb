@@ -1,0 +1,8 @@
+' Stand-in for the library of the licensed application, which is not available here. Its local
+' licence check always refuses. The launcher finds this file beside it and reads its file version.
+
+Public Module Func
+    Public Function LocalLicenseCheck(ByVal aApplicationId As UShort, ByVal aVersion As Short) As Boolean
+        Return False
+    End Function
+End Module
