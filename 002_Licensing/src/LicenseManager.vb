@@ -31,7 +31,7 @@ Friend Class LicenseManager
         Dim info As New LicenseInfo
 
         If keyFile <> "" Then
-            If AppHost.h.Computer.FileSystem.FileExists(keyFile) Then
+            If My.Computer.FileSystem.FileExists(keyFile) Then
                 'Doan code nay khong can sua 26-07-2013
                 Dim readFailed As Boolean = False
                 Dim stream As FileStream = New FileStream(keyFile, FileMode.Open, FileAccess.Read)

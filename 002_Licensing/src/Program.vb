@@ -1,0 +1,8 @@
+Module Program
+
+    <STAThread()>
+    Public Sub Main()
+        LauncherModule.Run()
+    End Sub
+
+End Module
