@@ -535,7 +535,7 @@ Partial Friend Class LicenseManager
             Dim license As ApplicationEntry.LicenseEntry = app.FindLicenseByVersion(aVersion)
             If license IsNot Nothing Then
                 Using regKey As Microsoft.Win32.RegistryKey = CreateKey(license.RegistryKey, RegPlaceEnum.CurrentUser)
-                    regKey.SetValue(aValueName, aValue, RegistryValueKind.String)
+                    regKey.SetValue(aValueName, CStr(aValue), RegistryValueKind.String)
                 End Using
             End If
         End If
