@@ -174,7 +174,7 @@ Friend Module LicenseTexts
 
     ''' <summary>Part of the name of the licensed application's library file beside the launcher.</summary>
     Friend Function LibraryFileMarker() As String
-        Return NameOf(EVVAVOTools) & ".dll"
+        Return NameOf(LibraryFileMarker)
     End Function
 
     Friend Function ManualCheckCommand() As String

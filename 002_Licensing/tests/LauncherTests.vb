@@ -60,10 +60,18 @@ Public Class LauncherTests
     End Function
 
     <Fact>
-    Public Sub WithoutFiveParametersNothingRuns()
+    Public Sub WithoutFiveParametersOrTheLibraryFileNothingRuns()
         SetCacValues("100")
         Assert.Equal(0, Run(Nothing))
         Assert.Equal(0, Run("Other,SilentAction,7,5"))
+        Dim library As String = IO.Path.Combine(Folder, LicenseTexts.LibraryFileMarker() & ".txt")
+        Dim aside As String = IO.Path.Combine(IO.Path.GetTempPath(), NameOf(LauncherTests))
+        IO.File.Move(library, aside)
+        Try
+            Assert.Equal(0, Run("Other,SilentAction,7,5,App,0"))
+        Finally
+            IO.File.Move(aside, library)
+        End Try
         Assert.Equal("onetwo", CacValues("100"))
     End Sub
 
