@@ -1,5 +1,5 @@
 ' Stand-in for the library of the licensed application, which is not available here. Its local
-' licence check always refuses. The launcher finds this file beside it and reads its file version.
+' licence check always refuses.
 
 Public Module Func
     Public Function LocalLicenseCheck(ByVal aApplicationId As UShort, ByVal aVersion As Short) As Boolean
