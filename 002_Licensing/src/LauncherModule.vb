@@ -66,7 +66,7 @@ Module LauncherModule
                     AppSettings.ApplicationName = CmdParam(inc)
                     inc = inc + 1
 
-                    Integer.TryParse(CmdParam(inc), CmdLineNbrAddtionnalAPIFunctionToCall)
+                    If CmdParam.Length > inc Then Integer.TryParse(CmdParam(inc), CmdLineNbrAddtionnalAPIFunctionToCall)
                     inc = inc + 1
 
 

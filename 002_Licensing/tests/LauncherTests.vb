@@ -84,6 +84,10 @@ Public Class LauncherTests
         Assert.Equal("", CacValues("100"))
         Assert.Equal("", CacValues("1200"))
         Assert.Equal("onetwo", CacValues("1300"))
+        ' Five parts are enough: the module count may be left off.
+        SetCacValues("100")
+        Assert.Equal(0, Run("Other,SilentAction,7,5,App"))
+        Assert.Equal("", CacValues("100"))
     End Sub
 
     <Fact>
