@@ -398,7 +398,7 @@ Friend Class RegistryCipher
         Try
             w = New CryptoStream(ms, dec, CryptoStreamMode.Read)
             r2 = New BinaryReader(w)
-            Return r2.ReadBytes(50)
+            Return r2.ReadBytes(InB.Length)
         Finally
             If Not (r2 Is Nothing) Then CType(r2, IDisposable).Dispose()
             If Not (w Is Nothing) Then CType(w, IDisposable).Dispose()

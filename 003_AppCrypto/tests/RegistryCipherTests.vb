@@ -17,6 +17,8 @@ Public Class RegistryCipherTests
     Public Sub GivenKeyRoundTripsBytesAndBlockFormattedText()
         Dim data As Byte() = {0, 1, 2, 250, 255}
         Assert.Equal(data, Cipher().DecryptToBytes(Cipher().EncryptBytes(data)))
+        Dim longData As Byte() = Enumerable.Range(0, 64).Select(Function(i) CByte(i)).ToArray()
+        Assert.Equal(longData, Cipher().DecryptToBytes(Cipher().EncryptBytes(longData)))
         Dim hex As String = Cipher().EncryptText("abc")
         Assert.Equal("abc", Cipher().DecryptText(RegistryCipher.FormatBlocks(hex)))
     End Sub
