@@ -171,7 +171,7 @@ Partial Friend Class LicenseManager
     ''' <summary>
     ''' Copies the LocalMachine tree to CurrentUser. The LocalMachine tree is deleted only when
     ''' every level copied, and never when the LocalMachine key is absent. If the delete fails, the
-    ''' copy runs again at the next construction and overwrites same-named values under CurrentUser.
+    ''' copy runs again at the next construction, but copies only the values CurrentUser lacks.
     ''' </summary>
     Friend Sub CleanLegacyRegistry()
         Dim succeeded As Boolean = True
@@ -199,8 +199,9 @@ Partial Friend Class LicenseManager
                     For i As Integer = 0 To UBound(valueNames)
                         Dim valueData As Object = sourceKey.GetValue(valueNames(i))
                         ' SetValue without a kind takes the kind from the value's .NET type, so
-                        ' the kind is inferred rather than copied.
-                        targetKey.SetValue(valueNames(i), valueData)
+                        ' the kind is inferred rather than copied. A value CurrentUser already holds
+                        ' is newer, and stays.
+                        If targetKey.GetValue(valueNames(i)) Is Nothing Then targetKey.SetValue(valueNames(i), valueData)
                     Next
                     subKeyNames = sourceKey.GetSubKeyNames()
                     For i As Integer = 0 To UBound(subKeyNames)
