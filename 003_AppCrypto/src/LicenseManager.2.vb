@@ -1024,7 +1024,7 @@ Partial Friend Class LicenseManager
     End Function
 
     ''' <summary>
-    ''' A Byte() passed to String.Format is formatted by its type name, not by its bytes.
+    ''' The unique code is written as hex bytes, as the cipher keys are.
     ''' </summary>
     Friend Function BuildConfigString() As String
         Dim result As String = Nothing
@@ -1032,7 +1032,7 @@ Partial Friend Class LicenseManager
         result &= String.Format(PayloadStrings.DecodeStringAt146Len30(), Me.RegistryKey) & PayloadStrings.DecodeStringAt456Len4()
         result &= String.Format(PayloadStrings.DecodeStringAt460Len20(), UserID) & PayloadStrings.DecodeStringAt456Len4()
         result &= String.Format(PayloadStrings.DecodeStringAt2940Len24(), Password) & PayloadStrings.DecodeStringAt456Len4()
-        result &= String.Format(PayloadStrings.DecodeStringAt1116Len32(), PcUniqueCode) & PayloadStrings.DecodeStringAt456Len4()
+        result &= String.Format(PayloadStrings.DecodeStringAt1116Len32(), BitConverter.ToString(If(PcUniqueCode, New Byte() {}))) & PayloadStrings.DecodeStringAt456Len4()
         For Each app As ApplicationEntry In Applications
             result &= app.BuildSummary()
         Next

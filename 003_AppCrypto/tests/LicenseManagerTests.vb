@@ -25,6 +25,7 @@ Public Class LicenseManagerTests
         Assert.Contains("USER0001", config)
         Assert.Contains("Sample App", config)
         Assert.Contains("Export", config)
+        Assert.Contains("01-02-03-04-05-06", config)
     End Sub
 
     <Fact>
