@@ -654,6 +654,7 @@ Partial Friend Class LicenseManager
                     Applications.Add(app)
                 End If
             Next
+            result = True
         End Using
         Return result
     End Function
@@ -707,6 +708,7 @@ Partial Friend Class LicenseManager
                 _userIdDefDisp = CInt(regKey.GetValue(PayloadStrings.DecodeStringAt2276Len26()))
             Catch ex As Exception
             End Try
+            result = True
         End Using
         Return result
     End Function
@@ -1288,6 +1290,7 @@ Partial Friend Class LicenseManager
                         Next
                     End Using
                 Next
+                result = True
             End Using
             Return result
         End Function
@@ -1379,6 +1382,7 @@ Partial Friend Class LicenseManager
                     Return result
                 End Try
                 cipher.SplitPayload(payload, _userID, _userLongID, _password, _pcUniqueCode)
+                result = True
             End Using
             Return result
         End Function
@@ -1789,6 +1793,7 @@ Partial Friend Class LicenseManager
                         result = True
                         Return result
                     End Try
+                    result = True
                 End Using
                 Return result
             End Function
@@ -2053,6 +2058,7 @@ Partial Friend Class LicenseManager
                         result = False
                         Return result
                     End Try
+                    result = True
                 End Using
                 Return result
             End Function

@@ -26,6 +26,13 @@ Public Class LicenseManagerTests
         Assert.Contains("Sample App", config)
         Assert.Contains("Export", config)
         Assert.Contains("01-02-03-04-05-06", config)
+        ' Each load reports that it loaded.
+        Assert.True(manager.LoadUserData())
+        Assert.True(license.LoadLicense())
+        Assert.True(opt.LoadOption())
+        Assert.True(manager.FindApplication(5).LoadEntry())
+        Assert.True(manager.FindApplication(5).LoadLicenses())
+        Assert.True(manager.LoadApplications())
     End Sub
 
     <Fact>
