@@ -714,8 +714,8 @@ Partial Friend Class LicenseManager
     End Function
 
     Friend Sub SaveAll()
-        ' Passing -1 keeps bk from running for an excluded ID, since that call needs aExcludeId
-        ' above 0.
+        ' Passing -1 keeps CopyCredentialsToApplication from running for an excluded ID, since that
+        ' call needs aExcludeId above 0.
         SaveUserData(-1)
         For Each app As ApplicationEntry In Applications
             app.SaveEntry()
@@ -756,7 +756,7 @@ Partial Friend Class LicenseManager
             ' the next call to write the same data again.
             _changeFlags = 0
             If aExcludeId > 0 Then
-                bk(aExcludeId)
+                CopyCredentialsToApplication(aExcludeId)
             End If
             ' The stored payload is read back instead of the fields. When the ID was not 8
             ' characters the value is empty, and no application is visited.
@@ -784,14 +784,14 @@ Partial Friend Class LicenseManager
                         Catch ex As Exception
                             Continue For
                         End Try
-                        ' bk runs for each numeric application key other than aExcludeId whose
-                        ' saved ID equals the root's saved ID and whose saved password differs.
-                        ' Non-numeric names are skipped through the CInt failure.
+                        ' CopyCredentialsToApplication runs for each numeric application key other
+                        ' than aExcludeId whose saved ID equals the root's saved ID and whose saved
+                        ' password differs. Non-numeric names are skipped through the CInt failure.
                         If childId <> aExcludeId Then
                             app = New ApplicationEntry(Me.RegistryKey & PayloadStrings.DecodeStringAt144Len2() & childName, CipherIv, CipherKey)
                             app.LoadLicenses()
                             If app.UserID = savedUserID AndAlso app.Password <> savedPassword Then
-                                bk(childId)
+                                CopyCredentialsToApplication(childId)
                             End If
                         End If
                     Next
@@ -804,7 +804,7 @@ Partial Friend Class LicenseManager
     ''' Hands the root's saved credentials on to the application's key, under the values that
     ''' LoadEntry reads before the root's, so the application loads them at its next load.
     ''' </summary>
-    Private Sub bk(ByVal aAppId As Integer)
+    Private Sub CopyCredentialsToApplication(ByVal aAppId As Integer)
         Dim app As New ApplicationEntry(Me.RegistryKey, CStr(aAppId), CipherIv, CipherKey)
         Using rootKey As Microsoft.Win32.RegistryKey = OpenKey(Me.RegistryKey, False, RegPlaceEnum.CurrentUser)
             app.AppCN = CStr(rootKey.GetValue(PayloadStrings.DecodeStringAt822Len4()))
@@ -1393,7 +1393,7 @@ Partial Friend Class LicenseManager
         Friend Sub SaveEntry()
             SaveApplicationId()
             For Each license As LicenseEntry In Licenses
-                license.ge()
+                license.SaveLicense()
             Next
         End Sub
 
@@ -1803,7 +1803,7 @@ Partial Friend Class LicenseManager
             ''' (an unset date as 0), and its name and installation folder joined by the comma that
             ''' LoadLicense splits on. Then each option saves itself.
             ''' </summary>
-            Friend Sub ge()
+            Friend Sub SaveLicense()
                 If _changeFlags <> 0 Then
                     Dim pack = Function(aDate As DateTime) As UShort
                                    If aDate = Nothing Then Return 0
