@@ -72,9 +72,9 @@ Friend Class RegistryCipher
         mCreateName = providers(aIndex, 0)
     End Sub
 
-    Friend Sub New(ByVal aCect As CryptoConfigEnum)
-        createObject = System.Security.Cryptography.CryptoConfig.CreateFromName(providers(aCect, 0))
-        mCreateName = providers(aCect, 0)
+    Friend Sub New(ByVal aCryptoConfig As CryptoConfigEnum)
+        createObject = System.Security.Cryptography.CryptoConfig.CreateFromName(providers(aCryptoConfig, 0))
+        mCreateName = providers(aCryptoConfig, 0)
     End Sub
 
     Friend Sub New(ByVal aProvider As String)
@@ -97,24 +97,24 @@ Friend Class RegistryCipher
         Dim J As Integer
         Dim I As Integer
         Dim tmpCh As String
-        Dim loop2 As Boolean = False
-        Dim loop3 As Boolean = False
+        Dim misplacedSeparator As Boolean = False
+        Dim nonHexDigit As Boolean = False
 
         NormalizeHex = ""
         While sName.IndexOf(PayloadStrings.DecodeStringAt202Len2()) > 0
             J = sName.IndexOf(PayloadStrings.DecodeStringAt202Len2())
-            If J Mod 8 > 0 Then loop2 = True
+            If J Mod 8 > 0 Then misplacedSeparator = True
             sName = sName.Substring(0, J) & sName.Substring(J + 1)
         End While
-        If loop2 Then NormalizeHex = PayloadStrings.DecodeStringAt750Len38()
+        If misplacedSeparator Then NormalizeHex = PayloadStrings.DecodeStringAt750Len38()
         If sName.Length Mod 8 > 0 Then NormalizeHex += PayloadStrings.DecodeStringAt1036Len40()
         For I = 0 To sName.Length - 1
             tmpCh = sName.Substring(I, 1)
             If (tmpCh < PayloadStrings.DecodeStringAt32Len2() OrElse tmpCh > PayloadStrings.DecodeStringAt210Len2()) AndAlso (tmpCh < PayloadStrings.DecodeStringAt228Len2() OrElse tmpCh > PayloadStrings.DecodeStringAt866Len2()) Then
-                loop3 = True
+                nonHexDigit = True
             End If
         Next
-        If loop3 Then NormalizeHex += PayloadStrings.DecodeStringAt616Len86()
+        If nonHexDigit Then NormalizeHex += PayloadStrings.DecodeStringAt616Len86()
     End Function
 
     ' ************************************************************
@@ -130,7 +130,7 @@ Friend Class RegistryCipher
                 If mRegistryKey = "" Then
                     Throw New ApplicationException(PayloadStrings.DecodeStringAt1632Len80())
                 Else
-                    CreateValue()
+                    LoadValue()
                 End If
             End If
             If secureKey = "" Or secureIV = "" Then
@@ -139,7 +139,7 @@ Friend Class RegistryCipher
                 Key = BitConverter.ToString(CType(CallByName(createObject, PayloadStrings.DecodeStringAt162Len6(), CallType.Get), Byte()))
                 IV = BitConverter.ToString(CType(CallByName(createObject, PayloadStrings.DecodeStringAt1584Len4(), CallType.Get), Byte()))
                 SaveValue()
-                CreateValue()
+                LoadValue()
             End If
             If secureKey = "" Or secureIV = "" Then
                 Throw New ApplicationException(PayloadStrings.DecodeStringAt3066Len32())
@@ -163,7 +163,7 @@ Friend Class RegistryCipher
                 If mRegistryKey = "" Then
                     Throw New ApplicationException(PayloadStrings.DecodeStringAt1632Len80())
                 Else
-                    CreateValue()
+                    LoadValue()
                 End If
             End If
             If secureKey = "" Or secureIV = "" Then
@@ -172,7 +172,7 @@ Friend Class RegistryCipher
                 Key = BitConverter.ToString(CType(CallByName(createObject, PayloadStrings.DecodeStringAt162Len6(), CallType.Get), Byte()))
                 IV = BitConverter.ToString(CType(CallByName(createObject, PayloadStrings.DecodeStringAt1584Len4(), CallType.Get), Byte()))
                 SaveValue()
-                CreateValue()
+                LoadValue()
             End If
             If secureKey = "" Or secureIV = "" Then
                 Throw New ApplicationException(PayloadStrings.DecodeStringAt3066Len32())
@@ -196,7 +196,7 @@ Friend Class RegistryCipher
                 If mRegistryKey = "" Then
                     Throw New ApplicationException(PayloadStrings.DecodeStringAt1632Len80())
                 Else
-                    CreateValue()
+                    LoadValue()
                 End If
             End If
             If secureKey = "" Or secureIV = "" Then
@@ -224,7 +224,7 @@ Friend Class RegistryCipher
             If mRegistryKey = "" Then
                 Throw New ApplicationException(PayloadStrings.DecodeStringAt1632Len80())
             Else
-                CreateValue()
+                LoadValue()
             End If
         End If
         If secureKey = "" Or secureIV = "" Then
@@ -236,7 +236,7 @@ Friend Class RegistryCipher
     End Function
 
 
-    Private Sub CreateValue()
+    Private Sub LoadValue()
         If Not String.IsNullOrEmpty(mCreateName) AndAlso mRegistryKey.IndexOf(mCreateName) = -1 Then mRegistryKey += PayloadStrings.DecodeStringAt144Len2() & mCreateName
         Dim regKey As Microsoft.Win32.RegistryKey = Registry.CurrentUser.OpenSubKey(mRegistryKey, False)
         Try
@@ -244,8 +244,8 @@ Friend Class RegistryCipher
                 Exit Sub
             End If
 
-            Dim regallKey As String = regKey.GetValue(REGISTRY_KEY)
-            If (regallKey Is Nothing) Then
+            Dim regSecureKey As String = regKey.GetValue(REGISTRY_KEY)
+            If (regSecureKey Is Nothing) Then
                 Exit Sub
             End If
 
@@ -253,7 +253,7 @@ Friend Class RegistryCipher
             If (regIV Is Nothing) Then
                 Exit Sub
             End If
-            secureKey = regallKey
+            secureKey = regSecureKey
             secureIV = regIV
         Finally
             If (regKey IsNot Nothing) Then
@@ -447,47 +447,46 @@ Friend Class RegistryCipher
         Return ""
     End Function
 
-    '从序列号字符串解密信息
-    Friend Sub SplitPayload(ByVal SerialNumber As String, ByRef ProductName As String, ByRef CustomerID As String, ByRef ExpireDate As String, ByRef SerialNumberBytes() As Byte)
-        ProductName = ""
-        CustomerID = ""
-        ExpireDate = ""
-        SerialNumberBytes = Nothing
-        Dim SerialNumberBytes2(), StringBytes(), SerialNumberBufferBytes() As Byte
+    ' Decrypts the credential payload that LicenseManager.BuildLicenseBlock lays out.
+    Friend Sub SplitPayload(ByVal aPayload As String, ByRef aUserID As String, ByRef aLongID As String, ByRef aPassword As String, ByRef aUniqueCode() As Byte)
+        aUserID = ""
+        aLongID = ""
+        aPassword = ""
+        aUniqueCode = Nothing
+        Dim plainBytes(), StringBytes(), uniqueCodeBytes() As Byte
         Dim StringResult As String
 
         Try
-            SerialNumberBytes2 = DecryptToBytes(SerialNumber)
+            plainBytes = DecryptToBytes(aPayload)
         Catch e As Exception
             Exit Sub
         End Try
 
-        If SerialNumberBytes2 Is Nothing OrElse SerialNumberBytes2.Length < 46 Then
+        If plainBytes Is Nothing OrElse plainBytes.Length < 46 Then
             Exit Sub
         End If
 
         ReDim StringBytes(39)
 
-        Array.Copy(SerialNumberBytes2, 0, StringBytes, 0, 40)
+        Array.Copy(plainBytes, 0, StringBytes, 0, 40)
 
-        ReDim SerialNumberBufferBytes(5)
+        ReDim uniqueCodeBytes(5)
 
-        Array.Copy(SerialNumberBytes2, 40, SerialNumberBufferBytes, 0, 6)
+        Array.Copy(plainBytes, 40, uniqueCodeBytes, 0, 6)
 
-        SerialNumberBytes = SerialNumberBufferBytes
+        aUniqueCode = uniqueCodeBytes
 
-        '序列号明文 
-        '产品／客户编号／过期日期
+        ' Plain text: user ID (8), long ID (20), password (12), each padded.
 
         StringResult = Encoding.ASCII.GetString(StringBytes)
 
-        ProductName = StringResult.Substring(0, 8)
-        ProductName = ProductName.Replace(PayloadStrings.DecodeStringAt1114Len2(), "")
-        CustomerID = StringResult.Substring(8, 20)
-        CustomerID = CustomerID.Replace(PayloadStrings.DecodeStringAt1114Len2(), "")
+        aUserID = StringResult.Substring(0, 8)
+        aUserID = aUserID.Replace(PayloadStrings.DecodeStringAt1114Len2(), "")
+        aLongID = StringResult.Substring(8, 20)
+        aLongID = aLongID.Replace(PayloadStrings.DecodeStringAt1114Len2(), "")
 
-        Dim strResult As String = StringResult.Substring(28)
-        ExpireDate = strResult.Replace(PayloadStrings.DecodeStringAt1114Len2(), "")
+        Dim passwordText As String = StringResult.Substring(28)
+        aPassword = passwordText.Replace(PayloadStrings.DecodeStringAt1114Len2(), "")
     End Sub
 
 End Class
