@@ -257,7 +257,7 @@ Friend Class RegistryCipher
             secureIV = regIV
         Finally
             If (regKey IsNot Nothing) Then
-                CType(regKey, System.IDisposable).Dispose()
+                regKey.Dispose()
             End If
         End Try
     End Sub
@@ -269,7 +269,7 @@ Friend Class RegistryCipher
             regKey.SetValue(REGISTRY_IV, secureIV)
         Finally
             If (regKey IsNot Nothing) Then
-                CType(regKey, System.IDisposable).Dispose()
+                regKey.Dispose()
             End If
         End Try
     End Sub
@@ -304,8 +304,8 @@ Friend Class RegistryCipher
             w.FlushFinalBlock()
             r = BitConverter.ToString(ms.ToArray).Replace(PayloadStrings.DecodeStringAt202Len2(), "")
         Finally
-            If Not (w Is Nothing) Then CType(w, IDisposable).Dispose()
-            If Not (ms Is Nothing) Then CType(ms, IDisposable).Dispose()
+            If Not (w Is Nothing) Then w.Dispose()
+            If Not (ms Is Nothing) Then ms.Dispose()
         End Try
         Return r
     End Function
@@ -334,8 +334,8 @@ Friend Class RegistryCipher
             w.FlushFinalBlock()
             r = BitConverter.ToString(ms.ToArray).Replace(PayloadStrings.DecodeStringAt202Len2(), "")
         Finally
-            If Not (w Is Nothing) Then CType(w, IDisposable).Dispose()
-            If Not (ms Is Nothing) Then CType(ms, IDisposable).Dispose()
+            If Not (w Is Nothing) Then w.Dispose()
+            If Not (ms Is Nothing) Then ms.Dispose()
         End Try
         Return r
     End Function
@@ -368,9 +368,9 @@ Friend Class RegistryCipher
             r2 = New StreamReader(w, Encoding.UTF8)
             r = r2.ReadToEnd
         Finally
-            If Not (r2 Is Nothing) Then CType(r2, IDisposable).Dispose()
-            If Not (w Is Nothing) Then CType(w, IDisposable).Dispose()
-            If Not (ms Is Nothing) Then CType(ms, IDisposable).Dispose()
+            If Not (r2 Is Nothing) Then r2.Dispose()
+            If Not (w Is Nothing) Then w.Dispose()
+            If Not (ms Is Nothing) Then ms.Dispose()
         End Try
         Return r
     End Function
@@ -400,9 +400,9 @@ Friend Class RegistryCipher
             r2 = New BinaryReader(w)
             Return r2.ReadBytes(InB.Length)
         Finally
-            If Not (r2 Is Nothing) Then CType(r2, IDisposable).Dispose()
-            If Not (w Is Nothing) Then CType(w, IDisposable).Dispose()
-            If Not (ms Is Nothing) Then CType(ms, IDisposable).Dispose()
+            If Not (r2 Is Nothing) Then r2.Dispose()
+            If Not (w Is Nothing) Then w.Dispose()
+            If Not (ms Is Nothing) Then ms.Dispose()
         End Try
     End Function
 
