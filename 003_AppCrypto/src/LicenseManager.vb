@@ -77,17 +77,17 @@ Partial Friend Class LicenseManager
         ' The array is declared by upper bound, not length, so it holds 8 + 12 + (n − 1) + 20 + 1
         ' = 40 + n bytes for an n-byte unique code. A 16-byte code gives 56 bytes, exactly the
         ' four parts. UBound throws when the unique code is Nothing.
-        Dim targetDate(tmpID.Length + tmpPass.Length + UBound(aUniqueCode) + tmpLongID.Length) As Byte
-        Dim targetDateIndex As Integer = 0
+        Dim targetData(tmpID.Length + tmpPass.Length + UBound(aUniqueCode) + tmpLongID.Length) As Byte
+        Dim targetDataIndex As Integer = 0
 
         ' The block is laid out as ID (8), long ID (20), password (12), then the unique code. This
         ' is not the parameter order, and changing the order or a width changes the stored layout.
-        BelneDex.BytesTools.ArrayCopy(tmpID, targetDate, targetDateIndex)
-        BelneDex.BytesTools.ArrayCopy(tmpLongID, targetDate, targetDateIndex)
-        BelneDex.BytesTools.ArrayCopy(tmpPass, targetDate, targetDateIndex)
-        BelneDex.BytesTools.ArrayCopy(aUniqueCode, targetDate, targetDateIndex)
+        BelneDex.BytesTools.ArrayCopy(tmpID, targetData, targetDataIndex)
+        BelneDex.BytesTools.ArrayCopy(tmpLongID, targetData, targetDataIndex)
+        BelneDex.BytesTools.ArrayCopy(tmpPass, targetData, targetDataIndex)
+        BelneDex.BytesTools.ArrayCopy(aUniqueCode, targetData, targetDataIndex)
 
-        Return targetDate
+        Return targetData
 
     End Function
 
